@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="~/OP/ConsolidateAdvanceEntry.aspx.vb"
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="ConsolidateAdvanceEntry.aspx.vb"
     Inherits="OP_ConsolidateAdvanceEntry" %>
 
 <!DOCTYPE html>
