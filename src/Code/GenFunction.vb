@@ -12,8 +12,9 @@ Namespace Cylaza.Mediware.CAS.Core
             End If
         End Sub
 
+        ' Startup scripts are rendered one after another: each ends its statement.
         Public Sub RunScript(ByVal page As Page, ByVal script As String, Optional ByVal addScriptTags As Boolean = True)
-            ScriptManager.RegisterStartupScript(page, page.GetType(), Guid.NewGuid().ToString(), script, addScriptTags)
+            ScriptManager.RegisterStartupScript(page, page.GetType(), Guid.NewGuid().ToString(), script & ";", addScriptTags)
         End Sub
 
         Public Sub AddToLogFile(ByVal message As String, ByVal ex As Exception)

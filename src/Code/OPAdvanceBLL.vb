@@ -65,11 +65,12 @@ Namespace Cylaza.Mediware.CAS.Core
             Return SqlHelper.GetTable("SELECT ar_slno, ar_no, to_char(ard_date, 'DD/MM/YYYY') AS ard_date, arn_amount, arn_refund FROM advance WHERE pt_no = @p0 ORDER BY ar_slno", ptno)
         End Function
 
-        ' The advance with its refund and balance, and the audit rows of its edits and cancel.
-        Public Function GetTransHistory(ByVal arslno As String) As DataSet
+        ' The advance with its refund and balance, amounts to the hospital's decimals, and the audit rows of its edits and cancel.
+        Public Function GetTransHistory(ByVal arslno As String, ByVal decimals As Integer) As DataSet
             Dim ds As New DataSet
-            ds.Tables.Add(SqlHelper.GetTable("SELECT ar_slno, ar_no, to_char(ard_date, 'DD/MM/YYYY') AS ard_date, arn_amount, arn_refund + ard_settled AS arn_refund, arn_amount - arn_refund - ard_settled AS balance, 'A' AS ow_type FROM advance WHERE ar_slno = @p0", arslno))
-            ds.Tables.Add(SqlHelper.GetTable("SELECT to_char(l.apd_created, 'DD/MM/YYYY HH24:MI') AS apd_created, l.apc_before, l.apc_after, l.apc_reason FROM applog l JOIN advance a ON l.apc_docno = a.ar_no AND l.apc_mhcode = a.mh_code WHERE a.ar_slno = @p0 AND l.apc_type = 'ADVANCE' ORDER BY l.apd_created", arslno))
+            ds.Tables.Add(SqlHelper.GetTable("SELECT ar_slno AS ""AR_SLNO"", ar_no AS ""AR_NO"", to_char(ard_date, 'DD/MM/YYYY') AS ""ARD_DATE"", round(arn_amount, @p1)::text AS ""ARN_AMOUNT"", round(arn_refund + ard_settled, @p1)::text AS ""ARN_REFUND"", " &
+                "round(arn_amount - arn_refund - ard_settled, @p1)::text AS ""BALANCE"", ar_slno AS ""ReceiptSlNo"", 'A' AS ""OW_TYPE"", round(arn_amount, @p1)::text AS ""BILL_AMOUNT"", round(arn_refund + ard_settled, @p1)::text AS ""RECEIPT_AMOUNT"" FROM advance WHERE ar_slno = @p0", arslno, decimals))
+            ds.Tables.Add(SqlHelper.GetTable("SELECT to_char(l.apd_created, 'DD/MM/YYYY HH24:MI') AS ""APD_CREATED"", l.apc_before AS ""APC_BEFORE"", l.apc_after AS ""APC_AFTER"", l.apc_reason AS ""APC_REASON"" FROM applog l JOIN advance a ON l.apc_docno = a.ar_no AND l.apc_mhcode = a.mh_code WHERE a.ar_slno = @p0 AND l.apc_type = 'ADVANCE' ORDER BY l.apd_created", arslno))
             Return ds
         End Function
 

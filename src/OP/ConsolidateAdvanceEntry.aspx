@@ -10,27 +10,23 @@
     <!-- #EndEditable -->
     <!-- #BeginEditable "head" -->
 
+    <script type="text/javascript" src="../node_modules/jquery/dist/jquery.min.js"></script>
     <script type="text/javascript">
 
         function OnPageLoad() {
             if ('<%=Request("arslno")%>' != '') {
                 if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>' == 'IP') {
                             document.getElementById("hdfCheck").value = "IP";
-                            if ('<%=Request("arslno")%>' != '') {
+                }
                 if ('<%=Request("Cmodule")%>' == 'OP' || '<%=Request("Module")%>' == 'OP') {
                 document.getElementById("hdfCheck").value = "OP";
-                if ('<%=Request("arslno")%>' != '') {
-                if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>' == 'IP') {
-                document.getElementById("hdfCheck").value = "IP";
-                if ('<%=Request("arslno")%>' != '') {
+                }
                 if ('<%=Request("Cmodule")%>' == 'BL' || '<%=Request("Module")%>' == 'BL') {
                 document.getElementById("hdfCheck").value = "BL";
-                if ('<%=Request("arslno")%>' != '') {
+                }
                 if ('<%=Request("Cmodule")%>' == 'PB' || '<%=Request("Module")%>' == 'PB') {
                 document.getElementById("hdfCheck").value = "PB";
-                if ('<%=Request("arslno")%>' != '') {
-                if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>' == 'IP') {
-                    document.getElementById("hdfCheck").value = "IP";
+                }
             var _ArSlno = '<%=Request("arslno")%>';
             if (_ArSlno.trim().length > 0) {
                 $('#divTransHistory').html("<div id='divPageLoad'></div>");
@@ -45,7 +41,7 @@
 
                 $.ajax({
                     type: "POST",
-                    url: '../Transactions/ConsolidateAdvanceEntry.aspx/GetTransHistory',
+                    url: 'ConsolidateAdvanceEntry.aspx/GetTransHistory',
                     data: '{_Ppno: "0", _AnLckReq: "IP", _ScreenCode: "0", _ArSlno: "' + _ArSlno + '",_decimalCount:"' + $("#hidDecimal").val() + '", _Module: "' + Modules + '", _MhCode: "' + _MhCode + '" }',
                     contentType: "application/json; charset=utf-8",
                     dataType: "json",
@@ -97,35 +93,6 @@
                     }
                 });
             }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
-                }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
-                }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
-                }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
-                }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
-                            }
-                }
-                else {
-                    OnRepeaterLoad();
-                }
             }
             else {
                 OnRepeaterLoad();
@@ -134,34 +101,210 @@
 
     </script>
     <script type="text/javascript">
-        '<%=Request("Module")%>'
+        var TransHistoryTable = '';
+
+        function PageMethod(name, paramData, success) {
+            $.ajax({
+                type: "POST",
+                url: 'ConsolidateAdvanceEntry.aspx/' + name,
+                data: JSON.stringify({ paramData: paramData }),
+                contentType: "application/json; charset=utf-8",
+                dataType: "json",
+                success: function (data) { if (data.d) success(data.d); }
+            });
+        }
+
+        // Looks up the patient typed in the patient ID box and shows who it is; a refused patient leaves none selected.
+        function Patientinfo() {
+            if ($.trim($('#txtPatientID').val()) == '') return;
+            PageMethod('GetPatient', { ptno: $.trim($('#txtPatientID').val()), hocode:
         '<%=Session("HoCode")%>'
-        if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>'
-        '<%=Session("HoCode")%>'
-        if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>'
+            }, function (r) {
+                var found = r.ptno != '0';
+                if (!found) r = { PMsg: r.PMsg || 'Patient ' + r.patientno + ' not found', photo: '../img/nophoto.png' };
+                $.each({ ptname: 'name', gender: 'gender', age: 'age', address: 'address', mobile: 'mobile' }, function (id, key) { $('#' + id).text(r[key] || ''); });
+                $.each({ hidPtno: 'ptno', hidPtname: 'name', hidGender: 'gender', hidAge: 'age', hidAddress: 'address', hidMobile: 'mobile', hidPhoto: 'photo', hidIpNo: 'IpNo' }, function (id, key) { $('#' + id).val(r[key] || ''); });
+                $('#imgPhoto').attr('src', r.photo);
+                if (found) {
+                    $('#txtPatientID').val(r.ptno);
+                    $('#advno').text(r.advno);
+                    $('#advdate').text(r.advdate);
+                }
+                if (r.PMsg) ShowError('Warning', r.PMsg); else $('#divMessage').hide();
+            });
+        }
+
+        function SearchPatient() {
                 if ('<%=Request("Module")%>'.length > 0) {
                     var Modules = '<%=Request("Module")%>';
                 }
                 else {
                     var Modules = '<%=Request("Cmodule")%>';
                 }
+                window.parent.$("#CallingPageDiv").attr('src', "../OP/PatientSearch.aspx?from=advance&HoCode=" + '<%=Session("HoCode")%>' + "&Module=" + Modules);
+        }
+
+        function GetSwipeMachine() {
+            PageMethod('GetSwipeMachine', { SwCode: $('#hfswaipeMachineCode').val() }, function (r) { $('#ddlSwipe').val(r.Bkc_Code); });
+        }
+
+        // Card and cheque/DD details the hospital marks mandatory, and fields of the class Mandatoryinpage.
+        function CheckMandatory() {
+            var checks = [['txtCardAmt', 'hdncardno', 'txtCardNo', 'Enter card no'], ['txtCardAmt', 'hdncardname', 'txtCreditCardName', 'Enter card name'],
+                ['txtCardAmt', 'hdnexpiry', 'txtCardExpDate', 'Enter expiry date'], ['txtCardAmt', 'hdnreceipt', 'txtReceiptNo', 'Enter receipt no'],
+                ['txtChequeDDAmt', 'hdnReference', 'txtReference', 'Enter reference']];
+            for (var i = 0; i < checks.length; i++) {
+                var c = checks[i];
+                if (parseFloat($('#' + c[0]).val()) > 0 && $('#' + c[1]).val() == 'Y' && $.trim($('#' + c[2]).val()) == '') {
+                    ShowError('Warning', c[3]);
+                    $('#' + c[2]).focus();
+                    return false;
+                }
+            }
+            var empty = $('.Mandatoryinpage').filter(function () { return $.trim($(this).val()) == '' || $(this).val() == '0'; });
+            if (empty.length > 0) {
+                ShowError('Warning', 'Enter mandatory fields');
+                empty.first().focus();
+                return false;
+            }
+            return true;
+        }
+
+        // Save ("S" new, "E" a loaded advance) or cancel ("D"); an edit or cancel needs the reason and authority.
+        function SaveAdvance(mode) {
                 if ('<%=Request("Module")%>'.length > 0) {
                     var Modules = '<%=Request("Module")%>';
                 }
                 else {
                     var Modules = '<%=Request("Cmodule")%>';
                 }
-                window.parent.$("#CallingPageDiv").attr('src', "../OP/PatientSearch.aspx?from=advance&HoCode=" + '<%=Session("HoCode")%>'
+            if (mode == 'S' && $('#hdnedit').val() == 'E') mode = 'E';
+            if (mode != 'D' && !CheckMandatory()) return false;
+            if (mode == 'S') {
+                $('#hdfCheck').val(Modules);
+            } else {
+                if ($.trim($('#txtreason').val()) == '' || $('#DdlAuthority').val() == '0') {
+                    ShowError('Warning', 'Enter reason and select authority');
+                    return false;
+                }
+                $('#hdnreason').val($.trim($('#txtreason').val()));
+                $('#hdnauthcode').val($('#DdlAuthority').val());
+            }
+            $('#hdnedit').val(mode);
+            __doPostBack('btnadvsav', '');
+            return false;
+        }
+
+        // Prints the advance saved or loaded last by loading this page for it in the hidden frame.
+        function PrintAdvance() {
                 if ('<%=Request("Module")%>'.length > 0) {
                     Modules = '<%=Request("Module")%>';
                 }
                 else {
                     Modules = '<%=Request("Cmodule")%>';
                 }
-        if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>'
-        '<%=Session("UserName")%>'
-        '<%=Session("HoCode")%>'
-        if ('<%=Request("Cmodule")%>' == 'IP' || '<%=Request("Module")%>'
+            if ($('#hdnarslno').val() != '') {
+                $('#ifrmPrint').off('load').on('load', function () { this.contentWindow.print(); })
+                    .attr('src', 'ConsolidateAdvanceEntry.aspx?Module=' + Modules + '&arslno=' + $('#hdnarslno').val());
+            }
+            return false;
+        }
+
+        function ShowPrintDialog() {
+            $('#divMessage').hide();
+            if (confirm($('#divconfirmation').text())) PrintAdvance();
+        }
+
+        function ShowPrintDialogDigitalBill(ptno, name, mobile, billno) {
+            $('#divMessage').hide();
+            if (confirm('Advance saved successfully for ' + name + ' (' + ptno + '), mobile ' + mobile + '. Do you want to print?')) PrintAdvance();
+        }
+
+        function ShowError(type, msg) {
+            $('#divMessage').attr('class', 'divNormalMessage ' + type).html('<b>' + type + ':</b> ' + msg).show();
+        }
+
+        function FormatNumber(value, dec) {
+            if (dec === undefined) dec = $('#hidDecimal').val();
+            return (parseFloat(String(value).replace(/,/g, '')) || 0).toFixed(parseInt(dec) || 0);
+        }
+
+        function FormatValues() {
+            $('#txtCashAmt,#txtChequeDDAmt,#txtCardAmt').each(function () { this.value = FormatNumber(this.value); });
+        }
+
+        function GetTotal() {
+            var total = 0;
+            $('#txtCashAmt,#txtChequeDDAmt,#txtCardAmt').each(function () { total += parseFloat(FormatNumber(this.value)); });
+            $('#advtotal').text(FormatNumber(total));
+        }
+
+        // An amount of at most "digits" whole digits and not below "min", shown to the hospital's decimals.
+        function ValidateDecimal(id, digits, min) {
+            var value = parseFloat($('#' + id).val()) || 0;
+            if (value < min || Math.floor(value).toString().length > digits) {
+                ShowError('Warning', 'Enter valid amount');
+                value = 0;
+            }
+            $('#' + id).val(FormatNumber(value));
+            GetTotal();
+        }
+
+        function alpha(e) {
+            return /[A-Za-z0-9 .\/-]/.test(String.fromCharCode(e.which || e.keyCode));
+        }
+
+        function PreventText() {
+            $('.RedNumericValue').off('keypress.amount').on('keypress.amount', function (e) { return /[0-9.]/.test(String.fromCharCode(e.which)); });
+        }
+
+        function dateload() {
+            $('#txtDateOnInstrument,#txtCardExpDate').attr('placeholder', 'dd/mm/yyyy');
+        }
+
+        function DisableControl(id) {
+            if (id) $('#' + id).attr('disabled', 'disabled');
+        }
+
+        function CheckValidationAfterSave() {
+            PreventText();
+            FormatValues();
+            GetTotal();
+            $('#txtPatientID').focus();
+        }
+
+        // The Transaction History panel: its table is drawn again where the page-load request cleared it.
+        function ShowTransHistoryDialog() {
+            if ($('#tblTransHistoryData').length == 0) $('#divPageLoad').html(TransHistoryTable);
+            OnRepeaterLoad();
+        }
+
+        function OnRepeaterLoad() {
+            $('.trDetail').hide();
+            $('.imgExpandHistory').off('click').on('click', function () { $(this).closest('tr').next('.trDetail').toggle(); });
+        }
+
+        // The edits and cancel of the advance, from its audit rows.
+        function BindTransHistory(rows) {
+            var html = '';
+            $.each(rows, function (idx, el) { html += '<tr><td>' + el.APD_CREATED + '</td><td>' + el.APC_BEFORE + '</td><td>' + el.APC_AFTER + '</td><td>' + el.APC_REASON + '</td></tr>'; });
+            $('#divadvhis').html(html == '' ? '' : '<table width="100%" class="TblGrid"><thead><tr class="GridHead"><th>Changed</th><th>Before</th><th>After</th><th>Reason</th></tr></thead><tbody>' + html + '</tbody></table>');
+        }
+
+        $(function () {
+            TransHistoryTable = $('#divTransHistory').html();
+            $(document).on('click', '#btSave', function () { return SaveAdvance('S'); })
+                .on('click', '#btDelete', function () { return SaveAdvance('D'); })
+                .on('click', '#btnPrint,#btnPrintDummy', PrintAdvance)
+                .on('click', '#img1', SearchPatient)
+                .on('change', '#txtPatientID', Patientinfo)
+                .on('keydown', '#txtPatientID', function (e) { if (e.which == 13) { Patientinfo(); return false; } });
+            PreventText();
+            dateload();
+            FormatValues();
+            GetTotal();
+            if ($('#hdnarslno').val() == '') GetSwipeMachine();
+        });
     </script>
     <!-- #EndEditable -->
 </head>
@@ -177,6 +320,8 @@
             </ProgressTemplate>
         </asp:UpdateProgress>
         <div id="divMessage" class="divNormalMessage" style="display: none">
+        </div>
+        <div id="divconfirmation" style="display: none">
         </div>
         <asp:UpdatePanel ID="UpdatePanel1" runat="server">
             <ContentTemplate>
@@ -521,38 +666,6 @@
                                                 </tr>
                                             </thead>
                                             <tbody id="tblTransHistoryData">
-                                            </tbody>
-                                        </table>
-                                    </div>
-                                    <div style="height: auto; width: 100%; margin-top: 0.5%" id="divadvhis">
-                                    </div>
-                                </div>
-                            </div>
-                        </div>
-                    </div>
-                </div>
-                <div style="width: 98%; margin-left: auto; margin-right: auto;">
-                    <table style="width: 100%;">
-                        <tr>
-                            <td width="20%">
-                                Reason
-                            </td>
-                            <td>
-                                <asp:TextBox ID="txtreason" runat="server" CssClass="Mandatory" MaxLength="100" Style="width: 85%;"></asp:TextBox>
-                            </td>
-                        </tr>
-                        <tr>
-                            <td width="20%">Authority
-                            </td>
-                            <td>
-                                <asp:DropDownList ID="DdlAuthority" runat="server" class="chooseCombo Mandatory"
-                                    Width="88%">
-                                    <asp:ListItem Text="--Select--"></asp:ListItem>
-                                </asp:DropDownList>
-                            </td>
-                        </tr>
-                    </table>
-                </div>
                 <asp:Repeater ID="rptTransHistory" runat="server">
                     <HeaderTemplate>
                     </HeaderTemplate>
@@ -586,6 +699,38 @@
                                 </tbody> </table>
                             </FooterTemplate>
                 </asp:Repeater>
+                                            </tbody>
+                                        </table>
+                                    </div>
+                                    <div style="height: auto; width: 100%; margin-top: 0.5%" id="divadvhis">
+                                    </div>
+                                </div>
+                            </div>
+                        </div>
+                    </div>
+                </div>
+                <div style="width: 98%; margin-left: auto; margin-right: auto;">
+                    <table style="width: 100%;">
+                        <tr>
+                            <td width="20%">
+                                Reason
+                            </td>
+                            <td>
+                                <asp:TextBox ID="txtreason" runat="server" CssClass="Mandatory" MaxLength="100" Style="width: 85%;"></asp:TextBox>
+                            </td>
+                        </tr>
+                        <tr>
+                            <td width="20%">Authority
+                            </td>
+                            <td>
+                                <asp:DropDownList ID="DdlAuthority" runat="server" class="chooseCombo Mandatory"
+                                    Width="88%">
+                                    <asp:ListItem Text="--Select--"></asp:ListItem>
+                                </asp:DropDownList>
+                            </td>
+                        </tr>
+                    </table>
+                </div>
             </ContentTemplate>
             <Triggers>
                 <asp:AsyncPostBackTrigger ControlID="btnadvsav" EventName="ServerClick" />

@@ -395,6 +395,7 @@ Partial Class OP_ConsolidateAdvanceEntry
         Dim structdate As String = CDate(OPAdvanceBLL.GetAdvDate).ToString("dd/MM/yyyy")
         _genFun.ConvertToDate(structdate, advndate, "dd/MM/yyyy")
         advdate.InnerText = advndate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        advno.InnerText = OPAdvanceBLL.GetAdvNo(Session("HoCode").ToString())
         chbAdvanceOP.Checked = True
         chbAdvanceBill.Checked = True
         chbAdvancePharm.Checked = True
@@ -964,7 +965,7 @@ Partial Class OP_ConsolidateAdvanceEntry
                 Else
                     _genFun.RunScript(Me, "$('#btnPrint,#btnPrintDummy').removeAttr('disabled'); $('#btDelete').removeAttr('disabled');$('#txtPatientID').attr('disabled', 'disabled');DisableControl('" & controlId & "')", True)
                 End If
-                _genFun.RunScript(Me, "$('#btnAdvHistory').attr('style','height: 30px;');", True)
+                _genFun.RunScript(Me, "$('#btnTransHistory').attr('style','height: 30px;');", True)
             End If
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
@@ -1202,6 +1203,26 @@ Partial Class OP_ConsolidateAdvanceEntry
             Return Nothing
         End Try
     End Function
+    <System.Web.Services.WebMethod()> _
+    Public Shared Function GetTransHistory(ByVal _Ppno As String, ByVal _AnLckReq As String, ByVal _ScreenCode As String, ByVal _ArSlno As String, ByVal _decimalCount As String, ByVal _Module As String, ByVal _MhCode As String) As Dictionary(Of String, Object)
+        Dim objResult As New Dictionary(Of String, Object)
+        Dim advanceBll As New OPAdvanceBLL
+        Dim _genFun As New GenFunction
+        Try
+            Dim ds As DataSet = advanceBll.GetTransHistory(_ArSlno, Val(_decimalCount))
+            objResult.Add("TransHistoryDetails", ToRows(ds.Tables(0)))
+            objResult.Add("UpdatedRows", ToRows(ds.Tables(1)))
+            Return objResult
+        Catch ex As Exception
+            _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+            Return Nothing
+        End Try
+    End Function
+
+    Private Shared Function ToRows(ByVal dt As DataTable) As List(Of Dictionary(Of String, Object))
+        Return dt.Rows.Cast(Of DataRow)().Select(Function(row) dt.Columns.Cast(Of DataColumn)().ToDictionary(Function(col) col.ColumnName, Function(col) If(IsDBNull(row(col)), Nothing, row(col)))).ToList()
+    End Function
+
     Private Sub EditDelRights()
         Dim menuBll As New MenuBLL
         Dim dt As New DataTable
