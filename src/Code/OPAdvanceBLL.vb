@@ -48,8 +48,9 @@ Namespace Cylaza.Mediware.CAS.Core
         End Function
 
         Public Function AdvanceDetails(ByVal arslno As String) As DataTable
-            Return SqlHelper.GetTable("SELECT a.*, p.sac_alias, p.ptc_ptname, p.ptn_yearage, p.ptn_monthage, p.ptn_dayage, p.ptc_loadd1, p.ptc_loadd2, p.ptc_loadd3, p.ptc_loadd4, p.ptc_sex, p.ptc_mobile, p.ptc_patientimagename, " &
-                "a.opc_banktranstype || ',' || a.bp_code AS bp_code, a.arc_swbkcode || ',' || a.sw_code AS sw_code FROM advance a JOIN patient p ON p.pt_no = a.pt_no WHERE a.ar_slno = @p0", arslno)
+            Return SqlHelper.GetTable("SELECT a.pt_no, p.sac_alias, p.ptc_ptname, p.ptn_yearage, p.ptn_monthage, p.ptn_dayage, p.ptc_loadd1, p.ptc_loadd2, p.ptc_loadd3, p.ptc_loadd4, p.ptc_sex, p.ptc_mobile, p.ptc_patientimagename, " &
+                "a.ar_no, a.ard_date, a.arn_amount, a.arn_refund, a.ard_settled, a.arc_cancel, a.us_code, a.arc_finyear, a.arn_cheque, a.arc_chequno, a.arc_cheqdate, a.arc_ref, a.opc_banktranstype || ',' || a.bp_code AS bp_code, a.opc_banktranstype, a.bkc_code, a.arc_bank, " &
+                "a.arn_card, a.opc_cardno, a.opc_cardname, a.opc_cardappcode, a.opd_expdate, a.arc_swbkcode || ',' || a.sw_code AS sw_code, a.arn_cash, a.arc_description, a.opc_op, a.opc_ip, a.opc_bill, a.opc_pharm, a.opc_other FROM advance a JOIN patient p ON p.pt_no = a.pt_no WHERE a.ar_slno = @p0", arslno)
         End Function
 
         ' Count of cash closes made after the advance, on its day, by its user (and, for OP, its counter).

@@ -291,7 +291,7 @@
             $('#divadvhis').html(html == '' ? '' : '<table width="100%" class="TblGrid"><thead><tr class="GridHead"><th>Changed</th><th>Before</th><th>After</th><th>Reason</th></tr></thead><tbody>' + html + '</tbody></table>');
         }
 
-        $(function () {
+        document.addEventListener('DOMContentLoaded', function () {
             TransHistoryTable = $('#divTransHistory').html();
             $(document).on('click', '#btSave', function () { return SaveAdvance('S'); })
                 .on('click', '#btDelete', function () { return SaveAdvance('D'); })
