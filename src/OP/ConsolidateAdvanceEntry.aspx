@@ -267,6 +267,7 @@
         }
 
         function CheckValidationAfterSave() {
+            $('#hidPtname,#hidGender,#hidAge,#hidAddress,#hidMobile,#hidPhoto,#hidIpNo').val('');
             PreventText();
             FormatValues();
             GetTotal();
