@@ -33,9 +33,9 @@ Public Class Site
             End If
         Next
         For Each list As Match In Regex.Matches(Html, "<select name=""([^""]+)""[\s\S]*?</select>")
-            Form(list.Groups(1).Value) = WebUtility.HtmlDecode(Regex.Match(list.Value, "<option (?:selected=""selected"" )?value=""([^""]*)""").Groups(1).Value)
             Dim chosen As Match = Regex.Match(list.Value, "<option selected=""selected"" value=""([^""]*)""")
-            If chosen.Success Then Form(list.Groups(1).Value) = WebUtility.HtmlDecode(chosen.Groups(1).Value)
+            If Not chosen.Success Then chosen = Regex.Match(list.Value, "<option value=""([^""]*)""")
+            Form(list.Groups(1).Value) = WebUtility.HtmlDecode(chosen.Groups(1).Value)
         Next
         For Each area As Match In Regex.Matches(Html, "<textarea name=""([^""]+)""[^>]*>([\s\S]*?)</textarea>")
             Form(area.Groups(1).Value) = WebUtility.HtmlDecode(area.Groups(2).Value)
