@@ -282,7 +282,25 @@
 
         function OnRepeaterLoad() {
             $('.trDetail').hide();
-            $('.imgExpandHistory').off('click').on('click', function () { $(this).closest('tr').next('.trDetail').toggle(); });
+            // Each row's expand image opens the receipt details of its advance below it; a second click hides them.
+            $('.imgExpandHistory').off('click').on('click', function () {
+                var trDetail = $(this).closest('tr').next('.trDetail').toggle(), _decimal = $('#hidDecimal').val();
+                if (!trDetail.is(':visible')) return;
+                $.ajax({
+                    type: "POST",
+                    url: 'ConsolidateAdvanceEntry.aspx/GetTransHistory',
+                    data: '{_Ppno: "0", _AnLckReq: "IP", _ScreenCode: "0", _ArSlno: "' + $(this).data('arslno') + '",_decimalCount:"' + _decimal + '", _Module: "' + ('<%=Request("Module")%>' || '<%=Request("Cmodule")%>') + '", _MhCode: "<%=Session("HoCode")%>" }',
+                    contentType: "application/json; charset=utf-8",
+                    dataType: "json",
+                    success: function (data) {
+                        var _strAdvDetails = '<table width="100%" class="TblarsData TblGrid"><thead><tr class="GridHead"><td>AR(S)</td><td>Receipt No</td><td>Date</td><td>Amount</td><td>Refund</td><td>Balance</td></thead>';
+                        $.each(data.d.TransHistoryDetails, function (idx, el) {
+                            _strAdvDetails = _strAdvDetails + '<tbody><tr><td>' + el.AR_SLNO + '</td><td>' + el.AR_NO + '</td><td>' + el.ARD_DATE + '</td><td style="text-align: right;">' + FormatNumber(el.ARN_AMOUNT, _decimal) + '</td><td style="text-align: right;">' + FormatNumber(el.ARN_REFUND, _decimal) + '</td><td style="text-align: right;">' + FormatNumber(el.BALANCE, _decimal) + '</td></tr></tbody>';
+                        });
+                        trDetail.find('.divAdvDetl').html(_strAdvDetails + '</table>');
+                    }
+                });
+            });
         }
 
         // The edits and cancel of the advance, from its audit rows.
