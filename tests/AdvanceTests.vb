@@ -27,6 +27,25 @@ Public Class AdvanceTests
     End Sub
 
     <Fact>
+    Public Sub AnEditInIPKeepsTheIPOutletAndTakesTheSecurityDepositChoice()
+        screen.Open("?Module=IP&arslno=" & serial)
+        Assert.Contains("Data updated successfully", screen.Post("btnadvsav", "hdnedit=E", "hdfCheck=IP", "hdnreason=Deposit", "hdnauthcode=DA1", "chkOther=on"))
+        Assert.Equal("IPW01|Y", Site.Sql("SELECT concat_ws('|', ou_code, opc_other) FROM advance WHERE ar_slno = @p0", serial))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheRightsAnEditOrCancelPostedAnywayChangesNothing()
+        Site.Sql("UPDATE user_rights SET ur_edit = false, ur_delete = false")
+        Try
+            Assert.Contains("No rights for this action", Change("E", "txtCashAmt=900"))
+            Assert.Contains("No rights for this action", Change("D"))
+            Assert.Equal("700.00|", Site.Sql("SELECT concat_ws('|', arn_amount, coalesce(arc_cancel, '')) FROM advance WHERE ar_slno = @p0", serial))
+        Finally
+            Site.Sql("UPDATE user_rights SET ur_edit = true, ur_delete = true")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ACancelMarksTheAdvanceCancelledAndItCannotBeChangedAgain()
         Assert.Contains("Data cancelled successfully", Change("D"))
         Assert.Equal("C|Amount corrected|CASH1", Site.Sql("SELECT concat_ws('|', arc_cancel, arc_canremarks, arc_canuscode) FROM advance WHERE ar_slno = @p0", serial))

@@ -565,6 +565,11 @@ Partial Class OP_ConsolidateAdvanceEntry
         decimalCount = hidDecimal.Value
         Dim Total As Decimal
         Try
+            Dim rights As UserRightsDto = New UserProfileDAL().GetUserRightsByUniqueid(Session("UserCode"), Request("Module"), "OPADVANCEENTRY", Session("HoCode"))
+            If Not If(hdnedit.Value = "S", rights.Add, If(hdnedit.Value = "E", rights.Edit, rights.Delete)) Then
+                RunScript("ShowError('Warning','No rights for this action');")
+                Exit Sub
+            End If
             If txtPatientID.Text.Trim() <> hidPtno.Value.Trim() Then
                 _genFun.RunScript(Me, "ShowError('Warning','Patient id different from selected');")
                 txtPatientID.Focus()
@@ -654,7 +659,7 @@ Partial Class OP_ConsolidateAdvanceEntry
                         Exit Sub
                     End If
                 ElseIf hdfCheck.Value = "PB" Then
-                    If Convert.ToString(Session("PHCode")).Trim() = "" Then
+                    If Convert.ToString(Session("PHCounter")).Trim() = "" Then
                         _genFun.RunScript(Me, "ShowError('Warning','Select pharmacy counter');")
                         Exit Sub
                     End If
@@ -773,12 +778,12 @@ Partial Class OP_ConsolidateAdvanceEntry
                         ipcClose = OPAdvanceBLL.GetBLPHdayclose(hdnarslno.Value, hdnuser.Value, advndate)
 
                     End If
-                    If opcClose = "" Then
+                    If opcClose = "" Or opcClose = "N" Then
 
                         opcClose = "0"
 
                     End If
-                    If ipcClose = "" Then
+                    If ipcClose = "" Or ipcClose = "N" Then
 
                         ipcClose = "0"
 
@@ -803,6 +808,7 @@ Partial Class OP_ConsolidateAdvanceEntry
             End If
 
         Catch ex As Exception
+            RunScript("ShowError('Error','Failed to process advance');")
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
 
         End Try
@@ -1027,6 +1033,7 @@ Partial Class OP_ConsolidateAdvanceEntry
         OPAdvanceDto.OPC_IP = If(chbAdvanceIP.Checked = True, "Y", "N")
         OPAdvanceDto.OPC_BILL = If(chbAdvanceBill.Checked = True, "Y", "N")
         OPAdvanceDto.OPC_PHARM = If(chbAdvancePharm.Checked = True, "Y", "N")
+        OPAdvanceDto.Opc_Other = If(chkOther.Checked = True, "Y", "N")
 
         If hdfCheck.Value = "OP" Then
             Dim dtComp1 As New DataTable
@@ -1034,6 +1041,11 @@ Partial Class OP_ConsolidateAdvanceEntry
             dtComp1 = BLLComp.GetLabOutlet(Session("HoCode").ToString())
             If dtComp1.Rows.Count > 0 Then
                 OPAdvanceDto.OU_CODE = dtComp1.Rows(0)("OPC_OUCODE").ToString()
+            End If
+        ElseIf hdfCheck.Value = "IP" Then
+            Dim dtoutlet As DataTable = New InPatientBLL().GetOutletIp(Session("HoCode"))
+            If dtoutlet.Rows.Count > 0 Then
+                OPAdvanceDto.OU_CODE = dtoutlet.Rows(0)("OU_CODE").ToString()
             End If
         ElseIf hdfCheck.Value = "BL" Then
             OPAdvanceDto.OU_CODE = Session("OutletCode")
