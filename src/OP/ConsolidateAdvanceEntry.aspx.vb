@@ -73,7 +73,7 @@ Partial Class OP_ConsolidateAdvanceEntry
                 hidDecimal.Value = decimalCount
                 objGen.RunScript(Me, "$('#btnPrint,#btnPrintDummy').attr('disabled', 'disabled'); $('#btDelete').attr('disabled', 'disabled');", True)
                 lblCancel.Visible = False
-                Dim structdate As String = CDate(OPAdvanceBLL.GetAdvDate).ToString("dd/MM/yyyy")
+                Dim structdate As String = OPAdvanceBLL.GetAdvDate().ToString("dd/MM/yyyy")
                 _genFun.ConvertToDate(structdate, advndate, "dd/MM/yyyy")
                 advdate.InnerText = advndate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
                 advno.InnerText = OPAdvanceBLL.GetAdvNo(Session("HoCode").ToString())
@@ -115,7 +115,7 @@ Partial Class OP_ConsolidateAdvanceEntry
             Dim _Fmonth As Integer = _OPAdvanceBLL.GetHON_FMONTH()
             If _Fmonth = 1 Then
                 _finyear = structdate.Year
-            ElseIf Convert.ToInt32(structdate.Month) >= _Fmonth Then
+            ElseIf structdate.Month >= _Fmonth Then
                 _finyear = structdate.ToString("yy") & (Convert.ToInt64(structdate.ToString("yy")) + 1).ToString()
             Else
                 _finyear = (Convert.ToInt64(structdate.ToString("yy")) - 1).ToString() & structdate.ToString("yy")
@@ -249,7 +249,7 @@ Partial Class OP_ConsolidateAdvanceEntry
         Dim dischargeno As String = ""
         Dim msg As String = ""
         Dim patientStop As String = ""
-        Dim ageanme As String = Nothing
+        Dim agename As String = Nothing
         Try
             patientNum = patientBll.PatientNumberConvert(paramData("ptno"))
             patientStop = ""
@@ -307,22 +307,22 @@ Partial Class OP_ConsolidateAdvanceEntry
                 objResult.Add("gender", GetGender(dt.Rows(0)("ptc_sex")))
                 If Not IsDBNull(dt.Rows(0)("ptn_yearage")) Then
                     If dt.Rows(0)("ptn_yearage") > 0 Then
-                        ageanme = dt.Rows(0)("ptn_yearage") & "Y "
+                        agename = dt.Rows(0)("ptn_yearage") & "Y "
                     End If
                 End If
                 If Not IsDBNull(dt.Rows(0)("ptn_monthage")) Then
                     If dt.Rows(0)("ptn_monthage") > 0 Then
-                        ageanme = ageanme & dt.Rows(0)("ptn_monthage") & "M "
+                        agename = agename & dt.Rows(0)("ptn_monthage") & "M "
                     End If
                 End If
                 If Not IsDBNull(dt.Rows(0)("ptn_dayage")) Then
                     If dt.Rows(0)("ptn_dayage") > 0 Then
-                        ageanme = ageanme & dt.Rows(0)("ptn_dayage") & "D "
+                        agename = agename & dt.Rows(0)("ptn_dayage") & "D "
                     End If
 
                 End If
 
-                objResult.Add("age", ageanme)
+                objResult.Add("age", agename)
                 Dim place As String = dt.Rows(0)("ptc_loadd1").ToString()
                 place = place & IIf(place = "", "", IIf(dt.Rows(0)("ptc_loadd2").ToString() = "", "", "," & Environment.NewLine & dt.Rows(0)("ptc_loadd2").ToString()))
                 place = place & IIf(place = "", "", IIf(dt.Rows(0)("ptc_loadd3").ToString() = "", "", "," & Environment.NewLine & dt.Rows(0)("ptc_loadd3").ToString()))
@@ -330,7 +330,7 @@ Partial Class OP_ConsolidateAdvanceEntry
 
                 objResult.Add("address", place)
                 objResult.Add("mobile", dt.Rows(0)("ptc_mobile").ToString())
-                objResult.Add("advdate", CDate(advanceBll.GetAdvDate).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
+                objResult.Add("advdate", advanceBll.GetAdvDate().ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
                 objResult.Add("advno", advanceBll.GetAdvNo(paramData("hocode")))
 
             Else
@@ -392,7 +392,7 @@ Partial Class OP_ConsolidateAdvanceEntry
         ddlSwipe.SelectedValue = "0"
         hidPtno.Value = ""
         ddlBank.Visible = False
-        Dim structdate As String = CDate(OPAdvanceBLL.GetAdvDate).ToString("dd/MM/yyyy")
+        Dim structdate As String = OPAdvanceBLL.GetAdvDate().ToString("dd/MM/yyyy")
         _genFun.ConvertToDate(structdate, advndate, "dd/MM/yyyy")
         advdate.InnerText = advndate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
         advno.InnerText = OPAdvanceBLL.GetAdvNo(Session("HoCode").ToString())
@@ -818,8 +818,8 @@ Partial Class OP_ConsolidateAdvanceEntry
         Dim advanceBll As New OPAdvanceBLL()
         Dim dt As New DataTable
         Dim address As String
-        Dim CashAmt As Double
-        Dim cashAmount As Double
+        Dim cardAmount As Double
+        Dim chequeAmount As Double
         Dim controlId As String = Nothing
         Try
             dt = advanceBll.AdvanceDetails(arslno)
@@ -899,9 +899,9 @@ Partial Class OP_ConsolidateAdvanceEntry
                 End If
                 hdnarcfinyear.Value = dt.Rows(0)("ARc_finyear").ToString()
                 hdnedit.Value = "E"
-                cashAmount = Convert.ToDouble(dt.Rows(0)("Arn_Cheque"))
-                If cashAmount > 0 Then
-                    txtChequeDDAmt.Value = FormatNumber(cashAmount, CInt(decimalCount)).Replace(",", "")
+                chequeAmount = Convert.ToDouble(dt.Rows(0)("Arn_Cheque"))
+                If chequeAmount > 0 Then
+                    txtChequeDDAmt.Value = FormatNumber(chequeAmount, CInt(decimalCount)).Replace(",", "")
                     txtInstrumentNo.Text = dt.Rows(0)("ARC_CHEQUNO").ToString()
                     If Not IsDBNull(dt.Rows(0)("ARC_CHEQDATE")) Then
                         txtDateOnInstrument.Text = _genFun.GetDateString(CDate(dt.Rows(0)("ARC_CHEQDATE")), "dd/MM/yyyy")
@@ -928,8 +928,8 @@ Partial Class OP_ConsolidateAdvanceEntry
                     ddlBank.SelectedValue = "0"
                     ddlBankpymt.SelectedValue = "0"
                 End If
-                CashAmt = Convert.ToDouble(dt.Rows(0)("Arn_Card"))
-                If CashAmt > 0 Then
+                cardAmount = Convert.ToDouble(dt.Rows(0)("Arn_Card"))
+                If cardAmount > 0 Then
                     txtCardAmt.Value = FormatNumber(dt.Rows(0)("arn_card").ToString(), CInt(decimalCount)).Replace(",", "")
                     txtCardNo.Text = dt.Rows(0)("opc_cardno").ToString()
                     txtCreditCardName.Text = dt.Rows(0)("opc_cardname").ToString()
@@ -983,11 +983,8 @@ Partial Class OP_ConsolidateAdvanceEntry
         RunScript("PreventText();dateload();")
         Dim OPAdvanceDto As New OPAdvanceDto
         Dim ApplogDto As New ApplogDto
-        Dim cashAmount As Double
 
         OPAdvanceDto.PT_NO = txtPatientID.Text.Trim()
-
-        cashAmount = Convert.ToDouble(IIf(txtCashAmt.Value <> "", txtCashAmt.Value, 0))
 
         OPAdvanceDto.CashAmount = FormatNumber(Convert.ToDouble(IIf(txtCashAmt.Value <> "", txtCashAmt.Value, 0)), decimalCount)
 
@@ -1110,10 +1107,10 @@ Partial Class OP_ConsolidateAdvanceEntry
         Dim OPAdvanceDto As New OPAdvanceDto
         Dim ApplogDto As New ApplogDto
         Dim RefundAmt As Decimal
-        Dim cashAmount As Double
-        cashAmount = Convert.ToDouble(IIf(txtCashAmt.Value <> "", txtCashAmt.Value, 0)) + Convert.ToDouble(IIf(txtChequeDDAmt.Value <> "", txtChequeDDAmt.Value, 0)) + Convert.ToDouble(IIf(txtCardAmt.Value <> "", txtCardAmt.Value, 0))
+        Dim totalAmount As Double
+        totalAmount = Convert.ToDouble(IIf(txtCashAmt.Value <> "", txtCashAmt.Value, 0)) + Convert.ToDouble(IIf(txtChequeDDAmt.Value <> "", txtChequeDDAmt.Value, 0)) + Convert.ToDouble(IIf(txtCardAmt.Value <> "", txtCardAmt.Value, 0))
 
-        RefundAmt = FormatNumber(cashAmount, decimalCount)
+        RefundAmt = FormatNumber(totalAmount, decimalCount)
 
         OPAdvanceDto.Cancel = "C"
         OPAdvanceDto.SLNO = hdnarslno.Value
